@@ -118,8 +118,8 @@ Public Class FA_DiscountCategoryMarking
                     ' Counts are refreshed before the list is reloaded, so the button totals match
                     ' the newly saved links.
                     FillMarkedStatus()
-                    Me.FillRepeater(False)
                     grdMarking.PageIndex = 0
+                    Me.FillRepeater(False)
                     _genFun.RunScript(Me, "SetActiveButtonClass('btnMarked');", True)
                     Me.hdnAttrId.Value = "btnMarked"
                 Else
@@ -132,6 +132,7 @@ Public Class FA_DiscountCategoryMarking
             Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message _
                                        & " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','There is an Error')", True)
         End Try
     End Sub
 

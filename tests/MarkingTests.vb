@@ -117,6 +117,12 @@ Public Class MarkingTests
         Assert.Contains("ShowError('Info','Data Saved Successfully');", s.Html)
         Assert.Equal({"1", "2"}, {s.Value("btnMarkPending"), s.Value("btnMarked")})
         Assert.Equal("1,2", s.Rows())
+        Site.Sql("INSERT INTO FA_DISCOUNT_CATEGORY SELECT g, 'Zone ' || g FROM generate_series(10, 30) g;" &
+                 "INSERT INTO FA_DISCOUNT_CATEGORY_MAP SELECT 'H1', g, 101, now() FROM generate_series(10, 20) g")
+        s.Click("btnMarkPending")
+        s.Click("grdMarking", argument:="Page$2")
+        s.Click("btSave", New Dictionary(Of String, String) From {{"grdMarking$ctl02$txtAccount", "Discount Allowed"}, {"grdMarking$ctl02$hdnAccCode", "103"}})
+        Assert.Equal("1,2,10,11,12,13,14,15,16,17", s.Rows())
     End Sub
 
     <Fact>
