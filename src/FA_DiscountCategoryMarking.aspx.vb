@@ -39,7 +39,6 @@ Public Class FA_DiscountCategoryMarking
             End If
 
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: Page_Load:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -55,7 +54,6 @@ Public Class FA_DiscountCategoryMarking
             Me.hdnAttrId.Value = "btnMarkPending"
             txtSearch.Value = Nothing
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: btnMarkPending_ServerClick:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -68,7 +66,6 @@ Public Class FA_DiscountCategoryMarking
             Me.hdnAttrId.Value = "btnMarked"
             txtSearch.Value = Nothing
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: btnMarked_ServerClick:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -83,7 +80,6 @@ Public Class FA_DiscountCategoryMarking
             Me.hdnAttrId.Value = "btnTotal"
             txtSearch.Value = Nothing
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: btnTotal_ServerClick:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -107,9 +103,7 @@ Public Class FA_DiscountCategoryMarking
                 Next
             End With
 
-            Dim res As Object
-            res = New Object
-            res = _FAInterfaceBLL.SaveDiscountCategoryMapping(strMapData)
+            Dim res As Object = _FAInterfaceBLL.SaveDiscountCategoryMapping(strMapData)
 
             ' A non-Boolean result shows no message and leaves the grid as it was.
             If TypeOf (res) Is Boolean Then
@@ -129,7 +123,6 @@ Public Class FA_DiscountCategoryMarking
             End If
 
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message _
                                        & " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")
             _genFun.RunScript(Me, "ShowError('Error','There is an Error')", True)
@@ -142,7 +135,6 @@ Public Class FA_DiscountCategoryMarking
             ' Paging keeps both the current list and the current search text.
             FillRepeaterByStatus(txtSearch.Value)
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: grdMarking_PageIndexChanging:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -151,7 +143,6 @@ Public Class FA_DiscountCategoryMarking
         Try
             FillRepeaterByStatus(txtSearch.Value)
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: btnView_ServerClick:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -162,7 +153,6 @@ Public Class FA_DiscountCategoryMarking
             grdMarking.PageIndex = 0
             FillRepeaterByStatus(txtSearch.Value)
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("FA_DiscountCategoryMarking: btnClear_ServerClick:" & ex.Message, Nothing, "", "")
         End Try
     End Sub
@@ -170,9 +160,8 @@ Public Class FA_DiscountCategoryMarking
     <WebMethod()> _
     Public Shared Function LoadAjax(paramData As Dictionary(Of String, String)) As String
         Dim _FAInterfaceBLL As New FAInterfaceBLL
-        Dim dt As New DataTable
+        Dim dt As DataTable
         Dim sbWhere As New Text.StringBuilder
-        sbWhere.Append("")
         Try
 
             ' Len of a missing session value is 0, so an expired session returns a message list
@@ -253,9 +242,7 @@ Public Class FA_DiscountCategoryMarking
 
     Sub FillRepeater(ByVal typ As Boolean, Optional ByVal all As String = "", Optional ByVal strKeywd As String = Nothing)
         Try
-            Dim dtMarking As New DataTable
-
-            dtMarking = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), typ, all, strKeywd)
+            Dim dtMarking As DataTable = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), typ, all, strKeywd)
 
             If dtMarking.Rows.Count > 0 And Not IsNothing(dtMarking) Then
                 grdMarking.DataSource = dtMarking
@@ -270,7 +257,6 @@ Public Class FA_DiscountCategoryMarking
             End If
 
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message _
                                        & " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
@@ -278,13 +264,7 @@ Public Class FA_DiscountCategoryMarking
 
     Sub FillMarkedStatus()
         Try
-            Dim dtPending As New DataTable
-            Dim dtMarked As New DataTable
-            Dim dtTotal As New DataTable
-
-            Dim _genFun As New GenFunction()
-
-            dtPending = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), True, "", Nothing)
+            Dim dtPending As DataTable = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), True, "", Nothing)
             ' When nothing is pending, a client click on btnTotal is triggered so the page opens
             ' on the full list.
             If dtPending.Rows.Count > 0 And Not IsNothing(dtPending) Then
@@ -293,14 +273,13 @@ Public Class FA_DiscountCategoryMarking
             End If
             btnMarkPending.Value = dtPending.Rows.Count
 
-            dtMarked = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), False, "", Nothing)
+            Dim dtMarked As DataTable = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), False, "", Nothing)
             btnMarked.Value = dtMarked.Rows.Count
 
-            dtTotal = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), False, "ALL", Nothing)
+            Dim dtTotal As DataTable = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), False, "ALL", Nothing)
             btnTotal.Value = dtTotal.Rows.Count
 
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message _
                                        & " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
@@ -313,7 +292,6 @@ Public Class FA_DiscountCategoryMarking
         If IsDBNull(ObjDate) Then
             Return ""
         Else
-            Dim _genFun As New GenFunction()
             Return _genFun.GetDateString(CDate(ObjDate), "dd/MM/yyyy")
         End If
     End Function
@@ -335,7 +313,6 @@ Public Class FA_DiscountCategoryMarking
                     Me.hdnAttrId.Value = "btnTotal"
             End Select
         Catch ex As Exception
-            Dim _genFun As New GenFunction()
             _genFun.AddToLogFile("Method : " & Reflection.MethodInfo.GetCurrentMethod.Name & " , Exception: " & ex.Message _
                                        & " Exception Path : " & Web.HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
