@@ -85,7 +85,7 @@ Public Class FA_DiscountCategoryMarking
     End Sub
 
     Protected Sub btSave_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btSave.ServerClick
-        Dim strMapData As New List(Of FAAccountMapDto)
+        Dim lstMapData As New List(Of FAAccountMapDto)
         Try
             With grdMarking
                 For i = 0 To grdMarking.Rows.Count - 1
@@ -98,12 +98,12 @@ Public Class FA_DiscountCategoryMarking
                         mapdto.AccountCode1 = CType(.Rows(i).FindControl("hdnAccCode"), HtmlInputHidden).Value
                         mapdto.HospitalCode = Session("HoCode")
                         mapdto.MainCode = CType(.Rows(i).FindControl("hdnDisCatCode"), HtmlInputHidden).Value
-                        strMapData.Add(mapdto)
+                        lstMapData.Add(mapdto)
                     End If
                 Next
             End With
 
-            Dim res As Object = _FAInterfaceBLL.SaveDiscountCategoryMapping(strMapData)
+            Dim res As Object = _FAInterfaceBLL.SaveDiscountCategoryMapping(lstMapData)
 
             ' A non-Boolean result shows no message and leaves the grid as it was.
             If TypeOf (res) Is Boolean Then
@@ -161,18 +161,18 @@ Public Class FA_DiscountCategoryMarking
     Public Shared Function LoadAjax(paramData As Dictionary(Of String, String)) As String
         Dim _FAInterfaceBLL As New FAInterfaceBLL
         Dim dt As DataTable
-        Dim sbWhere As New Text.StringBuilder
+        Dim sbHtml As New Text.StringBuilder
         Try
 
             ' Len of a missing session value is 0, so an expired session returns a message list
             ' instead of throwing.
             If Len(HttpContext.Current.Session("UserCode")) <= 0 Then
 
-                sbWhere.AppendLine("<Ul>")
-                sbWhere.AppendLine("<li><a><span style='color:red'>Session Expired</span></a><li>")
-                sbWhere.AppendLine("</Ul>")
+                sbHtml.AppendLine("<Ul>")
+                sbHtml.AppendLine("<li><a><span style='color:red'>Session Expired</span></a><li>")
+                sbHtml.AppendLine("</Ul>")
 
-                Return sbWhere.ToString()
+                Return sbHtml.ToString()
 
             End If
 
@@ -188,24 +188,24 @@ Public Class FA_DiscountCategoryMarking
                     ' Data Found" item is sent instead.
                     If dt.Rows.Count > 0 Then
 
-                        sbWhere.AppendLine("<Ul>")
+                        sbHtml.AppendLine("<Ul>")
                     End If
 
                     For Each dr As DataRow In dt.Rows
-                        sbWhere.AppendLine("<li><a href=" & Chr(34) & "javascript:SelectAccount('" & ScriptArgument(dr("CACC_DESC").ToString) & "'," & dr("NACC_CODE") & ",'" & ScriptArgument(paramData("CtrlId")) & "');" & Chr(34) & ">" & HighlightMatches(dr("CACC_DESC").ToString, paramData("sFilter")) & "</a></li>")
+                        sbHtml.AppendLine("<li><a href=" & Chr(34) & "javascript:SelectAccount('" & ScriptArgument(dr("CACC_DESC").ToString) & "'," & dr("NACC_CODE") & ",'" & ScriptArgument(paramData("CtrlId")) & "');" & Chr(34) & ">" & HighlightMatches(dr("CACC_DESC").ToString, paramData("sFilter")) & "</a></li>")
                     Next
 
                     If dt.Rows.Count > 0 Then
-                        sbWhere.AppendLine("</Ul>")
+                        sbHtml.AppendLine("</Ul>")
                     Else
-                        sbWhere.AppendLine("<Ul>")
-                        sbWhere.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
-                        sbWhere.AppendLine("</Ul>")
+                        sbHtml.AppendLine("<Ul>")
+                        sbHtml.AppendLine("<li><a><span style='color:red'>No Data Found</span></a><li>")
+                        sbHtml.AppendLine("</Ul>")
 
                     End If
             End Select
 
-            Return sbWhere.ToString()
+            Return sbHtml.ToString()
 
         Catch ex As Exception
             Dim _genFun As New GenFunction()
@@ -240,9 +240,9 @@ Public Class FA_DiscountCategoryMarking
         Return sb.ToString()
     End Function
 
-    Sub FillRepeater(ByVal typ As Boolean, Optional ByVal all As String = "", Optional ByVal strKeywd As String = Nothing)
+    Sub FillRepeater(ByVal pending As Boolean, Optional ByVal all As String = "", Optional ByVal strKeywd As String = Nothing)
         Try
-            Dim dtMarking As DataTable = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), typ, all, strKeywd)
+            Dim dtMarking As DataTable = _FAInterfaceBLL.GetDiscountCategoryMapping(Session("HoCode"), pending, all, strKeywd)
 
             If dtMarking.Rows.Count > 0 And Not IsNothing(dtMarking) Then
                 grdMarking.DataSource = dtMarking

@@ -21,10 +21,10 @@ Namespace Cylaza.Mediware.CAS.Core
         End Function
 
         ''' <summary>
-        ''' The hospital's discount categories: pending ones (typ True, no account), marked ones (typ False), or
-        ''' every one (typ False, all "ALL"), narrowed to names that hold the keyword in any case.
+        ''' The hospital's discount categories: pending ones (pending True, no account), marked ones (pending False), or
+        ''' every one (pending False, all "ALL"), narrowed to names that hold the keyword in any case.
         ''' </summary>
-        Public Function GetDiscountCategoryMapping(ByVal hospitalCode As String, ByVal typ As Boolean, ByVal all As String, ByVal keyword As String) As DataTable
+        Public Function GetDiscountCategoryMapping(ByVal hospitalCode As String, ByVal pending As Boolean, ByVal all As String, ByVal keyword As String) As DataTable
             Dim cmd As New NpgsqlCommand(
                 "SELECT c.NDISCAT_CODE, c.CDISCAT_DESC, a.NACC_CODE, a.CACC_DESC, m.DMARKED_ON" &
                 " FROM FA_DISCOUNT_CATEGORY c" &
@@ -33,8 +33,8 @@ Namespace Cylaza.Mediware.CAS.Core
                 " WHERE (@all OR (m.NDISCAT_CODE IS NULL) = @pending) AND strpos(lower(c.CDISCAT_DESC), lower(@kw)) > 0" &
                 " ORDER BY c.CDISCAT_DESC, c.NDISCAT_CODE")
             cmd.Parameters.AddWithValue("ho", hospitalCode)
-            cmd.Parameters.AddWithValue("all", Not typ AndAlso all = "ALL")
-            cmd.Parameters.AddWithValue("pending", typ)
+            cmd.Parameters.AddWithValue("all", Not pending AndAlso all = "ALL")
+            cmd.Parameters.AddWithValue("pending", pending)
             cmd.Parameters.AddWithValue("kw", If(keyword, ""))
             Return Fill(cmd)
         End Function
