@@ -192,7 +192,7 @@ Public Class FA_DiscountCategoryMarking
                     End If
 
                     For Each dr As DataRow In dt.Rows
-                        sbHtml.AppendLine("<li><a href=" & Chr(34) & "javascript:SelectAccount('" & ScriptArgument(dr("CACC_DESC").ToString) & "'," & dr("NACC_CODE") & ",'" & ScriptArgument(paramData("CtrlId")) & "');" & Chr(34) & ">" & HighlightMatches(dr("CACC_DESC").ToString, paramData("sFilter")) & "</a></li>")
+                        sbHtml.AppendLine("<li><a href=" & ControlChars.Quote & "javascript:SelectAccount('" & ScriptArgument(dr("CACC_DESC").ToString) & "'," & dr("NACC_CODE") & ",'" & ScriptArgument(paramData("CtrlId")) & "');" & ControlChars.Quote & ">" & HighlightMatches(dr("CACC_DESC").ToString, paramData("sFilter")) & "</a></li>")
                     Next
 
                     If dt.Rows.Count > 0 Then
